@@ -1,0 +1,19 @@
+Public Class QUAVABEXProductInfo
+    Public ProdName As String
+    Public ProdDesc As String
+    Public ProdVersion As Version
+    Public ProdKeyCode As Integer
+    Public ProdFileSize As Long
+    Public ProdQUAVABEXPrereq As String
+    Public ProdOSPrereq As String
+    Public Sub New()
+        ProdName = "ERROR"
+        ProdDesc = "ERROR"
+        ProdKeyCode = 0
+        Dim w As New Version(0, 0, 0, 0)
+        ProdVersion = w
+        ProdFileSize = 0
+        ProdQUAVABEXPrereq = "ERROR"
+        ProdOSPrereq = "ERROR"
+    End Sub
+End Class
