@@ -14,22 +14,6 @@ Imports System.Reflection
 
 Partial Public Class BatWatchFunctions
 
-    'Provides CRC32 API calls
-    Public Declare Function CRC32 Lib "CRC32.dll" (ByVal inBuff As Byte(), ByVal inOffset As Integer, _
-                                                   ByVal inBuffLen As Integer, _
-                                                   ByVal rtnCRC As Byte()) As Integer
-
-    'Provides Transaltion of Bytes
-    Public Declare Function InitArea Lib "ProcessBytes.dll" (ByVal ToArea() As Byte, ByVal ToLen As Integer, _
-                                                             ByVal InitChar As String) As Integer
-    Public Declare Function MoveArea Lib "ProcessBytes.dll" (ByVal ToArea() As Byte, ByVal ToOffset As Integer, _
-                                                             ByVal FromArea() As Byte, ByVal FromOffset As Integer, _
-                                                             ByVal ToLen As Integer) As Integer
-    Public Declare Function CompArea Lib "ProcessBytes.dll" (ByVal Area1() As Byte, ByVal Offset1 As Integer, _
-                                                             ByVal Area2() As Byte, ByVal Offset2 As Integer, _
-                                                             ByVal ToLen As Integer) As Integer
-
-
 #Region "BatWatch Declarations."
 
     'Registry locations (only have good entries there)
@@ -189,6 +173,32 @@ Partial Public Class BatWatchFunctions
         Catch error_variable As Exception
             Throw New Exception("UTL1002Error occured in Read Registry:" & error_variable.Message)
         End Try
+
+    End Function
+
+    ''' <summary>
+    ''' Reads the setting inName into outVal. Returns "" when it is found, or a message naming the
+    ''' setting when the key or the value is missing, or the value is blank and BlankOK is False.
+    ''' </summary>
+    Public Function GetSet(ByRef outVal As String, ByVal inName As String, _
+    Optional ByVal BlankOK As Boolean = False) As String
+
+        Dim wkVal As String
+
+        Try
+            wkVal = QUAVABEXReadRegistry(inName)
+        Catch error_variable As Exception
+            Return "Error retrieving Setting " & inName & ":" & error_variable.Message
+        End Try
+
+        If wkVal Is Nothing Then
+            Return "Error retrieving Setting " & inName & ":Setting does not exist."
+        End If
+        outVal = wkVal
+        If wkVal = "" And Not BlankOK Then
+            Return "Error retrieving Setting " & inName & ":Setting cannot be blank."
+        End If
+        Return ""
 
     End Function
 
@@ -2205,9 +2215,9 @@ Partial Public Class BatWatchFunctions
         ReDim WorkByte(Len(inStr) / 2 - 1)
         M1pos = 1
         For CharX = 1 To Len(inStr) / 2
-            M2 = InStr("0123456789ABCDEF", Mid(inStr, M1pos, 1)) - 1
+            M2 = Strings.InStr("0123456789ABCDEF", Mid(inStr, M1pos, 1)) - 1
             M1pos += 1
-            M2pos = InStr("0123456789ABCDEF", Mid(inStr, M1pos, 1)) - 1
+            M2pos = Strings.InStr("0123456789ABCDEF", Mid(inStr, M1pos, 1)) - 1
             M1pos += 1
             WorkByte(CharX - 1) = CByte((M2 * 16) + M2pos)
         Next

@@ -40,16 +40,6 @@ Module ModPublic
     Public DataPath As String
     Public currentDomain As AppDomain = AppDomain.CurrentDomain
     Public GErrProcName As String
-    Public Declare Function CRC32 Lib "CRC32.dll" (ByVal inBuff As Byte(), ByVal inOffset As Integer, _
-            ByVal inBuffLen As Integer, ByVal rtnCRC As Byte()) As Integer
-    Public Declare Function InitArea Lib "ProcessBytes.dll" (ByVal ToArea As Byte(), _
-        ByVal ToLen As Integer, ByVal InitChar As String) As Integer
-    Public Declare Function MoveArea Lib "ProcessBytes.dll" (ByVal ToArea As Byte(), _
-        ByVal ToOffset As Integer, ByVal FromArea As Byte(), ByVal FromOffset As Integer, _
-        ByVal ToLen As Integer) As Integer
-    Public Declare Function CompArea Lib "ProcessBytes.dll" (ByVal Area1 As Byte(), _
-        ByVal Offset1 As Integer, ByVal Area2 As Byte(), ByVal Offset2 As Integer, _
-        ByVal ToLen As Integer) As Integer
     Public Sub GlobalErrHandler(ByVal sender As Object, ByVal args As UnhandledExceptionEventArgs)
         Dim Ex As Exception = CType(args.ExceptionObject, Exception)
         ' GErrProcName is "ProcessError" only while ProcessError runs. An exception raised inside

@@ -53,7 +53,7 @@ Module Module1
     ''' Public key used by EncryptStr at uninstall. PvtFrDisk must hold its private half.
     ''' </summary>
     Public PubToDisk As String = "<RSAKeyValue>" & _
-                                "<Modulus>yA99NXIqT2aGHdCBiShkei2uYDDpQFeAIrlBv9DB86oUltOw3ZQvESeUvioskllQvTxvA1FnSi9Wkv6oKfMP3Mut8uZXWusfu3VQBqTPraXVhgqLYj/6PGsDMUegpdJKqqz0rKU7TaCicmW3JTRnLYfbNsYikeHk6ukrU96VMb0=</Modulus>" & _
+                                "<Modulus>rhEfUfcIgsIxHBvmnUs8KJfSXNdg5tu+fCzn8TGe0JHLzvmJAyvs4q+4BLodhdZSohbzfLtlZdZc5JunXGnwFOmFpyTvV61CRB/Vm6wjavlh1ofPxYND74AKJ/zykIqOG6fojiFSqd6UvqTuEeNeY5Kfz0kpMMj02Cqjew/RxUU=</Modulus>" & _
                                 "<Exponent>AQAB</Exponent>" & _
                                 "</RSAKeyValue>"
 
@@ -62,14 +62,14 @@ Module Module1
     ''' on the first block.
     ''' </summary>
     Public PvtFrDisk As String = "<RSAKeyValue>" & _
-                                "<Modulus>YOUR_RSA_MODULUS</Modulus>" & _
-                                "<Exponent>YOUR_RSA_EXPONENT</Exponent>" & _
-                                "<P>YOUR_RSA_P</P>" & _
-                                "<Q>YOUR_RSA_Q</Q>" & _
-                                "<DP>YOUR_RSA_DP</DP>" & _
-                                "<DQ>YOUR_RSA_DQ</DQ>" & _
-                                "<InverseQ>YOUR_RSA_INVERSEQ</InverseQ>" & _
-                                "<D>YOUR_RSA_D</D>" & _
+                                "<Modulus>rhEfUfcIgsIxHBvmnUs8KJfSXNdg5tu+fCzn8TGe0JHLzvmJAyvs4q+4BLodhdZSohbzfLtlZdZc5JunXGnwFOmFpyTvV61CRB/Vm6wjavlh1ofPxYND74AKJ/zykIqOG6fojiFSqd6UvqTuEeNeY5Kfz0kpMMj02Cqjew/RxUU=</Modulus>" & _
+                                "<Exponent>AQAB</Exponent>" & _
+                                "<P>1AsnVe0S+h2P2TlYpRJjMK+n0AVJ0gThYCa10L3VHVtmzXay5ya3DpZy7P0abdpUDF7ZD+Q1HAzPnq1wn8HBiQ==</P>" & _
+                                "<Q>0iaZzmqguYkA2d2+YCaR60brYF679MP0kYW5lmzsPWphnGSuOIJ4svGfmcDpmIydQ2ev8jQqvS6p0IOAZC2i3Q==</Q>" & _
+                                "<DP>MRDnqEV0l7XRfIV9kqz/kNuErGkc3OFOOY6bkdLrhqCI2FB4M27M+y4rJ9WlkPftbPNhrQC0nWoFfQVLQ1x1aQ==</DP>" & _
+                                "<DQ>E31c+lXNPifEmnAEPeqV0dor7i4bBGJABlb+lULYzgFVuClmNvtysjXSdXH8uBciZqPxH2dTJ2Ryf1IS0DejSQ==</DQ>" & _
+                                "<InverseQ>0+sE4VK9fHsXp4unvYqImMX5MvHJxvH2stfbG6Q7W1hjiKCudL4QjQNwN81zp/rplyoD2h5uAuHP5DHOl9OpEg==</InverseQ>" & _
+                                "<D>ZBoysddoDJKS3YBqIkEXCp0s+/lcn8b1h8HnbTzFAVsnIxM8KRfEtiSppgZGXiaABPk/85ZtXKBncYzWNX4y81D/2cCzdDhiw0+hTPYU1c2NFwAaVfyVqn/GBBYW/16STNTdjOlsxm4YUI9XwVE2+H3bJ+BMmmuSZhlUaHEnMeE=</D>" & _
                                 "</RSAKeyValue>"
 
     ' Temp strings
