@@ -1,5 +1,9 @@
 Imports System.Diagnostics
+Imports System.Linq
 Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Threading
 Imports Xunit
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
@@ -58,6 +62,54 @@ Public Class Harness
         psi.RedirectStandardError = True
         psi.EnvironmentVariables("MONO_REGISTRY_PATH") = If(inRegDir, RegDir)
         Return Process.Start(psi)
+    End Function
+
+    Public Shared Function FreePort() As Integer
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        FreePort = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+    End Function
+
+    ''' <summary>Waits until a server on inPort answers with inGreeting, or 30 seconds pass.</summary>
+    Public Shared Sub WaitServer(ByVal inPort As Integer, ByVal inGreeting As String)
+        For i As Integer = 1 To 300
+            Try
+                Using c As New TcpClient("127.0.0.1", inPort)
+                    If New StreamReader(c.GetStream()).ReadLine().StartsWith(inGreeting) Then Return
+                End Using
+            Catch ex As Exception
+            End Try
+            Thread.Sleep(100)
+        Next
+    End Sub
+
+    ''' <summary>Starts Debian's aiosmtpd on inPort, keeping each message it receives in the
+    ''' maildir inDir.</summary>
+    Public Shared Function StartSmtp(ByVal inPort As Integer, ByVal inDir As String) As Process
+        Dim p As Process = Process.Start(New ProcessStartInfo("/usr/bin/python3", _
+            "-m aiosmtpd -n -l 127.0.0.1:" & inPort & " -c aiosmtpd.handlers.Mailbox " & inDir) With {.UseShellExecute = False})
+        WaitServer(inPort, "220")
+        Return p
+    End Function
+
+    ''' <summary>The messages in the maildir, waiting up to 30 seconds for inCount of them.</summary>
+    Public Shared Function Mails(ByVal inDir As String, Optional ByVal inCount As Integer = 1) As String()
+        Dim f() As String = {}
+        For i As Integer = 1 To 300
+            If Directory.Exists(inDir & "/new") Then f = Directory.GetFiles(inDir & "/new")
+            If f.Length >= inCount Then Exit For
+            Thread.Sleep(100)
+        Next
+        Return f.Select(Function(x) File.ReadAllText(x)).ToArray()
+    End Function
+
+    ''' <summary>The text of every event log entry of inSource in inLog.</summary>
+    Public Shared Function Events(ByVal inLog As String, ByVal inSource As String) As String
+        Dim d As String = Path.Combine(EvDir, inLog)
+        If Not Directory.Exists(d) Then Return ""
+        Return String.Join(vbLf, Directory.GetFiles(d).Select(Function(x) File.ReadAllText(x)) _
+            .Where(Function(x) x.Contains("Source: " & inSource & vbLf)))
     End Function
 
 End Class
