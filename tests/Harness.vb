@@ -112,4 +112,12 @@ Public Class Harness
             .Where(Function(x) x.Contains("Source: " & inSource & vbLf)))
     End Function
 
+    Public Shared Function WaitFor(ByVal inTest As Func(Of Boolean)) As Boolean
+        For i As Integer = 1 To 300
+            If inTest() Then Return True
+            Thread.Sleep(100)
+        Next
+        Return False
+    End Function
+
 End Class

@@ -3738,7 +3738,15 @@ exitSMTP:
         tc.ReceiveTimeout = ReadTimeOutMS
 
         Try
-            bytesRead = ns.Read(IOBuff, IORC, IOBuff.Length - IORC)
+            ' A reply of several lines can come in several pieces: read on until its last line,
+            ' where a space follows the code, is in.
+            Do
+                bytesRead = ns.Read(IOBuff, IORC, IOBuff.Length - IORC)
+                IORC += bytesRead
+                IOString = System.Text.Encoding.ASCII.GetString(IOBuff, 0, IORC)
+            Loop Until bytesRead = 0 OrElse (IOString.EndsWith(vbCrLf) AndAlso _
+                Mid(IOString.Substring(IOString.TrimEnd().LastIndexOf(vbLf) + 1), 4, 1) <> "-")
+            bytesRead = IORC
         Catch ex As Exception
             If WriteLog Then LogMsg = LogMsg & vbCrLf & ex.Message
             Return 0

@@ -242,7 +242,7 @@ SndSub2:
         End If
         Try
             tSock.LingerState = New System.Net.Sockets.LingerOption(True, 10)   'Write packet to socket
-            tSock.Connect(SysName, PortNum)
+            tSock.Connect(SysName, SvrPortNum)
         Catch ex As Exception
             RMsg = "Connect error: " + ex.Message + " " & BatUtil.AddConnectErrNotes
             GoTo Rel1
@@ -291,6 +291,7 @@ Rel1:
             ' Both the relay error and the original direct-send error are logged so the whole
             ' failure can be seen.
             ProcessError("Unable to relay signal due to error:" + RMsg + vbCrLf + "Original error:" + inErrStr)
+            EMsg = RMsg
             GoTo Rel2
         End If
         ' A successful relay is logged only as a warning and returns an empty string, so Main

@@ -1333,11 +1333,36 @@ RetrunFail:
         Dim iDSSock As New TcpClient()
 
         iIOString = inMsg
+        RetMsg = ""
 
         Try
-            RetMsg = "Connect error: Test "
+            iDSSock.LingerState = New LingerOption(True, 10)
+            iDSSock.Connect(inHost, inPort)
+            iStream = iDSSock.GetStream
+            Dim OutBytes() As Byte = Encoding.ASCII.GetBytes(iIOString)
+            BatUtil.BuildPacket(OutBytes, iIOBuff, OutBytes.Length, iIOLen, BatUtil.CurrentCmdFmt, True, DebugMode)
+            iStream.Write(iIOBuff, 0, iIOLen)
         Catch ex As Exception
             RetMsg = "Connect error: " & ex.Message
+            GoTo CloseSock
+        End Try
+
+        'Read the reply, check its CRC and status
+        ReadLen = BatUtil.GetPacket(iDSSock, iStream, TaskName, BatUtil.CurrentCmdFmt, "Y", iIOBuff, iIOString, _
+                                    iIOLen, GetRC, CRC, SendCRC)
+        If ReadLen <> 0 Then
+            RetMsg = BatUtil.EMsg
+        ElseIf GetRC = "Y" Then
+            RetMsg = "CRC Error. Recieved " & BatUtil.ToHex(SendCRC) & ". Calculated " & BatUtil.ToHex(CRC) & _
+                ". Input String:" & iIOString
+        ElseIf RTrim(Mid(iIOString, 1, 2)) <> "00" Then
+            RetMsg = "SendSignal Reply Error: " & Trim(iIOString)
+        End If
+
+CloseSock:
+        Try
+            iDSSock.Close()
+        Catch ex As Exception
         End Try
 
         Return RetMsg
