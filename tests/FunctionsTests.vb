@@ -21,7 +21,7 @@ Public Class FunctionsTests
     <Fact>
     Public Sub GetSetReadsValueBlankAndMissing()
         Dim v As String = ""
-        Assert.Equal("", Bat.GetSet(v, "SvrPortNum"))
+        Assert.Equal("", Bat.GetSet(v, "DftSigSvrPort"))
         Assert.Equal("7788", v)
         Assert.Contains("DebugMode", Bat.GetSet(v, "DebugMode"))
         Assert.Equal("", Bat.GetSet(v, "DebugMode", True))

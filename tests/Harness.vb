@@ -71,11 +71,13 @@ Public Class Harness
         l.Stop()
     End Function
 
-    ''' <summary>Waits until a server on inPort answers with inGreeting, or 30 seconds pass.</summary>
+    ''' <summary>Waits until a server on inPort takes a connection and answers with inGreeting, or
+    ''' 30 seconds pass.</summary>
     Public Shared Sub WaitServer(ByVal inPort As Integer, ByVal inGreeting As String)
         For i As Integer = 1 To 300
             Try
                 Using c As New TcpClient("127.0.0.1", inPort)
+                    If inGreeting = "" Then Return
                     If New StreamReader(c.GetStream()).ReadLine().StartsWith(inGreeting) Then Return
                 End Using
             Catch ex As Exception

@@ -41,6 +41,10 @@ Partial Class Form1
     Friend WithEvents PictureBox1 As System.Windows.Forms.PictureBox
     Friend WithEvents Label8 As System.Windows.Forms.Label
     Friend WithEvents btnTestEmail As System.Windows.Forms.Button
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents btnEndBWSvr As System.Windows.Forms.Button
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents btnTestSignal As System.Windows.Forms.Button
 
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container
@@ -69,6 +73,10 @@ Partial Class Form1
         Me.Label7 = New System.Windows.Forms.Label
         Me.PictureBox1 = New System.Windows.Forms.PictureBox
         Me.Label8 = New System.Windows.Forms.Label
+        Me.Label9 = New System.Windows.Forms.Label
+        Me.btnEndBWSvr = New System.Windows.Forms.Button
+        Me.Label10 = New System.Windows.Forms.Label
+        Me.btnTestSignal = New System.Windows.Forms.Button
         Me.SuspendLayout()
         '
         'MainMenu1
@@ -224,6 +232,38 @@ Partial Class Form1
         Me.btnTestEmail.TabIndex = 72
         Me.btnTestEmail.Text = "X"
         '
+        'btnEndBWSvr
+        '
+        Me.btnEndBWSvr.Location = New System.Drawing.Point(24, 88)
+        Me.btnEndBWSvr.Name = "btnEndBWSvr"
+        Me.btnEndBWSvr.Size = New System.Drawing.Size(16, 16)
+        Me.btnEndBWSvr.TabIndex = 74
+        Me.btnEndBWSvr.Text = "X"
+        '
+        'Label9
+        '
+        Me.Label9.Location = New System.Drawing.Point(48, 88)
+        Me.Label9.Name = "Label9"
+        Me.Label9.Size = New System.Drawing.Size(168, 16)
+        Me.Label9.TabIndex = 75
+        Me.Label9.Text = "End a BatWatch Server"
+        '
+        'btnTestSignal
+        '
+        Me.btnTestSignal.Location = New System.Drawing.Point(24, 232)
+        Me.btnTestSignal.Name = "btnTestSignal"
+        Me.btnTestSignal.Size = New System.Drawing.Size(16, 16)
+        Me.btnTestSignal.TabIndex = 76
+        Me.btnTestSignal.Text = "X"
+        '
+        'Label10
+        '
+        Me.Label10.Location = New System.Drawing.Point(48, 232)
+        Me.Label10.Name = "Label10"
+        Me.Label10.Size = New System.Drawing.Size(280, 16)
+        Me.Label10.TabIndex = 77
+        Me.Label10.Text = "Send a Test Signal to a BatWatch Server"
+        '
         'Label6
         '
         Me.Label6.Location = New System.Drawing.Point(48, 64)
@@ -261,6 +301,10 @@ Partial Class Form1
         '
         Me.AutoScaleBaseSize = New System.Drawing.Size(5, 13)
         Me.ClientSize = New System.Drawing.Size(544, 289)
+        Me.Controls.Add(Me.Label10)
+        Me.Controls.Add(Me.btnTestSignal)
+        Me.Controls.Add(Me.Label9)
+        Me.Controls.Add(Me.btnEndBWSvr)
         Me.Controls.Add(Me.Label8)
         Me.Controls.Add(Me.btnTestEmail)
         Me.Controls.Add(Me.PictureBox1)

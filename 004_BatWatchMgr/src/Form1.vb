@@ -105,8 +105,12 @@ Partial Class Form1
         Help.ShowHelp(Me, BatUtil.HelpFileName, HelpNavigator.TableOfContents)
     End Sub
 
-    Private Sub btnEndBWSvr_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnEndBWSvr_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEndBWSvr.Click
         frmEndBWSvr.ShowDialog()
+    End Sub
+
+    Private Sub btnTestSignal_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnTestSignal.Click
+        frmTestSignal.ShowDialog()
     End Sub
 
     Private Sub btnTestEmail_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnTestEmail.Click

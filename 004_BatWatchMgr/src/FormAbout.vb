@@ -1,5 +1,3 @@
-Imports ModPublic.BatUtil
-
 Partial Class FormAbout
 
     Public Sub New()
@@ -12,9 +10,9 @@ Partial Class FormAbout
                                Handles MyBase.Load
         ' Populate form with version and company information
 
-        Dim version As String = System.Convert.ToString(CurrentVersion.Major) & "." & _
-                                System.Convert.ToString(CurrentVersion.Minor) & " " & _
-                                ZeroFill(CurrentVersion.Build, 4)
+        Dim version As String = System.Convert.ToString(BatUtil.CurrentVersion.Major) & "." & _
+                                System.Convert.ToString(BatUtil.CurrentVersion.Minor) & " " & _
+                                BatUtil.ZeroFill(BatUtil.CurrentVersion.Build, 4)
 
         lblText.Text = "BatWatch for Windows" & Chr(174) & " - Version " & version & ControlChars.CrLf
         lblText.Text &= "REGISTERED VERSION. LICENSE REQUIRED" & ControlChars.CrLf
@@ -26,21 +24,21 @@ Partial Class FormAbout
 
         lblText.Text &= ControlChars.CrLf
 
-        lblText.Text &= QUAVABEXInfo.QUAVABEXName & ControlChars.CrLf
-        lblText.Text &= QUAVABEXInfo.QUAVABEXAddr1 & ControlChars.CrLf
+        lblText.Text &= BatUtil.QUAVABEXInfo.QUAVABEXName & ControlChars.CrLf
+        lblText.Text &= BatUtil.QUAVABEXInfo.QUAVABEXAddr1 & ControlChars.CrLf
         ' VB treats Nothing as equal to "", so a missing or empty second address line is skipped
         ' instead of leaving a blank line.
-        If Not (QUAVABEXInfo.QUAVABEXAddr2 = "") Then
-            lblText.Text &= QUAVABEXInfo.QUAVABEXAddr2 & ControlChars.CrLf
+        If Not (BatUtil.QUAVABEXInfo.QUAVABEXAddr2 = "") Then
+            lblText.Text &= BatUtil.QUAVABEXInfo.QUAVABEXAddr2 & ControlChars.CrLf
         End If
-        lblText.Text &= QUAVABEXInfo.QUAVABEXCity & ", " & QUAVABEXInfo.QUAVABEXState & _
-                        "  " & QUAVABEXInfo.QUAVABEXZip5 & ControlChars.CrLf & ControlChars.CrLf
-        lblText.Text &= "Phone: " & QUAVABEXInfo.QUAVABEXPhone & ControlChars.CrLf
-        lblText.Text &= "Fax: " & QUAVABEXInfo.QUAVABEXFax & ControlChars.CrLf & ControlChars.CrLf
+        lblText.Text &= BatUtil.QUAVABEXInfo.QUAVABEXCity & ", " & BatUtil.QUAVABEXInfo.QUAVABEXState & _
+                        "  " & BatUtil.QUAVABEXInfo.QUAVABEXZip5 & ControlChars.CrLf & ControlChars.CrLf
+        lblText.Text &= "Phone: " & BatUtil.QUAVABEXInfo.QUAVABEXPhone & ControlChars.CrLf
+        lblText.Text &= "Fax: " & BatUtil.QUAVABEXInfo.QUAVABEXFax & ControlChars.CrLf & ControlChars.CrLf
 
-        lblText.Text &= QUAVABEXInfo.QUAVABEXHomePage & ControlChars.CrLf
-        lblText.Text &= QUAVABEXInfo.QUAVABEXSalesEmail & ControlChars.CrLf
-        lblText.Text &= QUAVABEXInfo.QUAVABEXTechEmail & ControlChars.CrLf & ControlChars.CrLf
+        lblText.Text &= BatUtil.QUAVABEXInfo.QUAVABEXHomePage & ControlChars.CrLf
+        lblText.Text &= BatUtil.QUAVABEXInfo.QUAVABEXSalesEmail & ControlChars.CrLf
+        lblText.Text &= BatUtil.QUAVABEXInfo.QUAVABEXTechEmail & ControlChars.CrLf & ControlChars.CrLf
 
     End Sub
 

@@ -87,18 +87,19 @@ Public Class FormEndBWSvr
         OrigUser = OrigUser + System.Environment.UserName
         Mid(OutCmd, 45, 60) = OrigUser
 
-        ' ASCII encoding turns any non-ASCII character into '?'. All 256 characters are sent.
+        ' ASCII encoding turns any non-ASCII character into '?'. The packet BuildPacket makes of
+        ' the 256 characters is sent.
         OutBuff = ASCIIEncoding.ASCII.GetBytes(OutCmd)
         ' InBuff(512) holds 513 bytes, so 513 is passed.
         IBLen = InBuff.Length
         'Call BatWatch server to have subtask ended
-        Call BatUtil.BuildPacket(OutBuff, InBuff, OutBuff.Length, IBLen, BatUtil.CurrentCmdFmt, True)
+        Call BatUtil.BuildPacket(OutBuff, InBuff, OutBuff.Length, IBLen, BatUtil.CurrentCmdFmt, True, False)
 
 
         Try
             NetStream1 = CmdClient.GetStream()
             'Send the command to the Server
-            NetStream1.Write(OutBuff, 0, OutBuff.Length)
+            NetStream1.Write(InBuff, 0, IBLen)
         Catch er1 As Exception
             lblMsg.Text = "Write Error" & er1.Message.ToString
         End Try

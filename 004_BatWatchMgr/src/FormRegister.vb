@@ -202,6 +202,16 @@ Public Class FormRegister
         HP1.HelpNamespace = BatUtil.HelpFileName
     End Sub
 
+    Private Function ReadCustSet(ByRef outVal As Object, ByVal inSetName As Object) As String
+        Try
+            outVal = BatUtil.QUAVABEXReadRegCust(CType(inSetName, String))
+        Catch exc As Exception
+            Return inSetName & " error: " & Mid(exc.Message, 8)
+        End Try
+        Return ""
+
+    End Function
+
     Private Function WriteCustSet(ByRef inVal As Object, ByVal inSetName As Object) As String
         Try
             BatUtil.QUAVABEXWriteRegCust(CType(inSetName, String), inVal)

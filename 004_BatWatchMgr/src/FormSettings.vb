@@ -11,6 +11,38 @@ Public Class FormSettings
 		AddHandler Me.Load, AddressOf FormSettings_Load
 	End Sub
 
+    ''' <summary>
+    ''' Fills every field from its setting; a setting that can't be read adds its message to lblMsg.
+    ''' </summary>
+    Private Sub FormSettings_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim Setting As String
+        lblMsg.Text = ""
+        SetHelp()
+        lblMsg.Text &= BatUtil.GetSet(txtDataPath.Text, BatUtil.regDataPath)
+        lblMsg.Text &= BatUtil.GetSet(txtSMTPServer.Text, BatUtil.regSMTPServer, True)
+        lblMsg.Text &= BatUtil.GetSet(txtSMTPPort.Text, BatUtil.regSMTPPort)
+        lblMsg.Text &= BatUtil.GetSet(txtSMTPSrcDomainName.Text, BatUtil.regSMTPSrcDomainName, True)
+        lblMsg.Text &= BatUtil.GetSet(txtSvrAdptAddr.Text, BatUtil.regSvrAdptAddr, True)
+        lblMsg.Text &= BatUtil.GetSet(txtSvrPortNum.Text, BatUtil.regSvrPortNum)
+        lblMsg.Text &= BatUtil.GetSet(txtDftSigSvrName.Text, BatUtil.regDftSigSvrName, True)
+        lblMsg.Text &= BatUtil.GetSet(txtDftSigSvrPort.Text, BatUtil.regDftSigSvrPort, True)
+        lblMsg.Text &= BatUtil.GetSet(Setting, BatUtil.regSigRelay)
+        chkSigRelay.Checked = (UCase(Trim(Setting)) = "TRUE")
+        Setting = ""
+        lblMsg.Text &= BatUtil.GetSet(Setting, BatUtil.regProductKey, True)
+        Perm1.Text = Mid(Setting, 1, 5)
+        Perm2.Text = Mid(Setting, 6, 5)
+        Perm3.Text = Mid(Setting, 11, 5)
+        Perm4.Text = Mid(Setting, 16, 5)
+        Perm5.Text = Mid(Setting, 21, 5)
+        Setting = ""
+        lblMsg.Text &= BatUtil.GetSet(Setting, BatUtil.regTempPW, True)
+        Temp1.Text = Mid(Setting, 1, 4)
+        Temp2.Text = Mid(Setting, 5, 4)
+        Temp3.Text = Mid(Setting, 9, 4)
+        lblMsg.Text &= BatUtil.GetSet(txtProductRel.Text, BatUtil.regProductRel)
+    End Sub
+
     Private Sub SetHelp()
         HP1.HelpNamespace = BatUtil.HelpFileName
         TT1.SetToolTip(txtDataPath, "The path where BatWatch places its application data.")
