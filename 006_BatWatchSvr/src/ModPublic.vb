@@ -54,11 +54,11 @@ Module ModPublic
 
     End Sub
     ''' <summary>
-    ''' Only the first inLen characters are tested, and only the digits 0-9 count. A length of zero
-    ''' is never numeric.
+    ''' Only the first inLen characters are tested, and only the digits 0-9 count. A length of zero,
+    ''' or a string shorter than inLen, is never numeric.
     ''' </summary>
     Public Function TestNumeric(ByVal inString As String, ByVal inLen As Integer) As Boolean
-        If inLen = 0 Then
+        If inLen = 0 Or Len(inString) < inLen Then
             Return False
         End If
         Dim i As Integer

@@ -353,6 +353,8 @@ DoReturn:
                 ProcessError("Error writing slack bytes in Signal file:" & ex.Message)
                 RC = "21"
                 Shutdown = True
+                OutRC = "21"
+                OutEMsg = "Error writing slack bytes in Signal file:" & ex.Message
                 GoTo CloseFile
             End Try
 
@@ -364,6 +366,8 @@ DoReturn:
         If wRC <> "" Then
             RC = "21"
             Shutdown = True
+            OutRC = "21"
+            OutEMsg = wRC
         End If
 CloseFile:
 
@@ -423,6 +427,12 @@ ReturnStatus:
         SigUser = RTrim(Mid(IOString, 15, 30))
         SigLRetry = RTrim(Mid(IOString, 45, 10))
         SigData = Mid(IOString, 55, 256)
+        If TestNumeric(SigLRetry, Len(SigLRetry)) = False Then
+            OutRC = "11"
+            OutEMsg = "Relay port not numeric."
+            ProcessError("Relay Error, port not numeric:" & SigLRetry)
+            GoTo ReturnStatus
+        End If
 
         'Write data to end of file
 
@@ -457,6 +467,8 @@ ReturnStatus:
                 ProcessError("Error writing slack bytes in Relay file:" & ex.Message)
                 RC = "21"
                 Shutdown = True
+                OutRC = "21"
+                OutEMsg = "Error writing slack bytes in Relay file:" & ex.Message
                 GoTo CloseFile
             End Try
 
@@ -470,6 +482,8 @@ ReturnStatus:
         If RWrc <> "" Then
             RC = "21"
             Shutdown = True
+            OutRC = "21"
+            OutEMsg = RWrc
         End If
 CloseFile:
 
@@ -602,6 +616,7 @@ ReturnStatus:
                 Else
                     ProcessError("TimerEvent Connect Error:" & ex.Message & vbCrLf & _
                         "Maximum retries reached.")
+                    newSend.Close()
                     Exit Sub
                 End If
             End Try
