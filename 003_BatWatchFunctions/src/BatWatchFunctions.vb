@@ -459,7 +459,7 @@ Partial Public Class BatWatchFunctions
         Catch ex As Exception
             Dim inner As New Exception
             Dim outErr As String = "The following exception occurred: " & ex.ToString & vbCrLf
-            inner = ex.InnerException
+            inner = ex
             Do While Not inner.InnerException Is Nothing
                 outErr = outErr & "--------------------------------" & vbCrLf
                 Dim str As String = inner.InnerException.ToString
@@ -3110,7 +3110,7 @@ exiterr:
         End If
         If CalcRC.RC(0).X > "2" Then
 
-            ReadString = "HELO " & inRec.SrcDomainName
+            ReadString = "HELO " & SrcDName
             NumWritten = WriteOut(ns, tcpSock, ReadString, inRec.WriteLog, outRec.LogMsg, True)
             If NumWritten = 0 Then
                 errmsg = "Error writing HELO to SMTP Server"
@@ -3278,6 +3278,7 @@ exiterr:
         End If
         ' DATA must get exactly 354; any other code, including a 2xx, leads to RSET.
         If CalcRC.RC(0).RC <> "354" Then
+            errmsg = "Error starting message data: " & ReadString
             RsetNeeded = True
             GoTo needrset
         End If
@@ -3419,7 +3420,7 @@ exiterr:
             If inAtch.ContentDisposition <> "" Then
                 WriteString = "Content-Disposition: " & inAtch.ContentDisposition
                 If inAtch.ContentDispositionFileName <> "" Then
-                    WriteString = WriteString & "; name=" & ChrW(34) & atchdispfilename & ChrW(34)
+                    WriteString = WriteString & "; filename=" & ChrW(34) & atchdispfilename & ChrW(34)
                 End If
                 WriteString = WriteString & vbCrLf
                 ReadString = ReadString & WriteString
@@ -3565,6 +3566,7 @@ exiterr:
         End If
 
         If CalcRC.RC(0).X > "2" Then
+            errmsg = "Error sending message body: " & ReadString
             RsetNeeded = True
             GoTo needrset
         End If

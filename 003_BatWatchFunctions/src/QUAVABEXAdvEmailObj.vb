@@ -39,9 +39,9 @@ End Class
                 Dim str As String
                 Dim i As Integer
                 For i = 1 To Len(Name)
-                    ' Each quote in Name gets a "/" put before it. For example, Name Ann "A"
-                    ' with Address x gives "Ann /"A/"" <x>.
-                    If Mid(Name, i, 1) = Chr(34) Then str = str & "/" 'when the address name contains a quote
+                    ' Each quote in Name gets a "\" put before it. For example, Name Ann "A"
+                    ' with Address x gives "Ann \"A\"" <x>.
+                    If Mid(Name, i, 1) = Chr(34) Then str = str & "\" 'when the address name contains a quote
                     str = str & Mid(Name, i, 1)
                 Next i
                 Return Chr(34) & str & Chr(34) & " <" & Address & ">"

@@ -41,7 +41,7 @@ Public Class SMTPRec
 
     Public Sub New()
         ServerPort = 25 'Default SMTP port is 25
-        MimeVersion = "1.1"
+        MimeVersion = "1.0"
         MimeComment = "QUAVABEX E-mail Utility 1.0"
         ContentType = "multipart/mixed"
         ContentCharset = "us-ascii"
