@@ -105,6 +105,9 @@ Public Class MgrTests
                     Assert.Equal("7788", .txtSvrPortNum.Text)
                     Assert.Equal("1.0", .txtProductRel.Text)
                     Assert.Equal(TempPW, .Temp1.Text & .Temp2.Text & .Temp3.Text)
+                    .txtSMTPPort.Text = ""
+                    .btnTestEmail.PerformClick()
+                    Assert.Equal("Value must be an integer.", .lblMsg.Text)
                     .txtSMTPPort.Text = "70000"
                     .btnOK.PerformClick()
                     Assert.Equal("Value must be in the range of 0 thru 65535.", .lblMsg.Text)

@@ -57,6 +57,7 @@ Public Class FormEmailInfo
         lblMsg.Text = EditFields()
         If lblMsg.Text <> "" Then
             Beep()
+            ClntSkt.Close()
             Exit Sub
         End If
 
@@ -102,6 +103,7 @@ Public Class FormEmailInfo
             RtnStr = WebSvc.SubEmlCust(OutBuff, CInt(T1))
         Catch Er1 As Exception
             lblMsg.Text = "Error connecting to the QUAVABEX server. Please try again later." & vbCrLf & "Internal message: " & Er1.Message
+            ClntSkt.Close()
             Exit Sub
         End Try
 

@@ -69,6 +69,7 @@ Public Class FormEndBWSvr
         Catch er1 As System.Exception
             ' if the connection failed, report it
             lblMsg.Text = "Connect error (Server may not be active)."
+            CmdClient.Close()
             Exit Sub
         End Try
 

@@ -312,8 +312,13 @@ Public Class FormSettings
     End Function
 
     Private Sub btnTestEmail_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnTestEmail.Click
-        ' The test uses the unvalidated text, so CDbl throws if the port box is blank or not
-        ' numeric. Port 0 tests through frmTestEmail, and any other port through frmSMTPTelnet.
+        ' The port is checked first, as on save. Port 0 tests through frmTestEmail, and any other
+        ' port through frmSMTPTelnet.
+        lblMsg.Text = EditPort(txtSMTPPort.Text)
+        If lblMsg.Text <> "" Then
+            txtSMTPPort.Focus()
+            Exit Sub
+        End If
         If CDbl(txtSMTPPort.Text) = 0 Then
             frmTestEmail.txtSMTP.Text = txtSMTPServer.Text
             frmTestEmail.ShowDialog()

@@ -60,6 +60,7 @@ Public Class FormTestBatSvr
         lblMsg.Text = EditFields()
         If lblMsg.Text <> "" Then
             Beep()
+            TCPClt.Close()
             Return
         End If
 
@@ -81,6 +82,7 @@ Public Class FormTestBatSvr
                             vbCrLf & "Verify the Name and port are correct. " & _
                             "Verify the server is started. " & _
                             "Make sure no routers/servers are blocking the ports."
+            TCPClt.Close()
             Return
         End Try
 

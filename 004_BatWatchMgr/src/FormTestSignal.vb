@@ -51,7 +51,7 @@ Public Class FormTestSignal
 
         ' A non-empty result means the fields are invalid, so nothing is sent.
         lblMsg.Text = EditFields()
-        If lblMsg.Text <> "" Then Beep() : Exit Sub
+        If lblMsg.Text <> "" Then Beep() : tc.Close() : Exit Sub
 
         ' Connect
         lblMsg.Text = "Connect:"
@@ -74,6 +74,7 @@ Public Class FormTestSignal
                                   & "are correct. Verify the server is " _
                                   & "started. Make sure no routers/servers " _
                                   & "are blocking the ports.")
+            tc.Close()
             Exit Sub
         End Try
         lblMsg.Text &= " OK"
