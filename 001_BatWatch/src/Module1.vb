@@ -403,7 +403,7 @@ Private Function GetStdin()
     ' closed.
     inByte = conIn.Read
     If inByte = -1 Then Exit Do
-    strInput = strInput & Chr(inByte)
+    strInput = strInput & ChrW(inByte)
   Loop
   GetStdin = strInput
 End Function
@@ -427,7 +427,9 @@ Private Sub ProcessError(ByVal inMsg As String)
   'Parms: Message to be written
   'Uses:  None
   'Sets:  None
+  GErrProcName = "ProcessError"
   BatUtil.ProcessMsg(ProcessHdr() & inMsg, EventLogEntryType.Error)
+  GErrProcName = ""
 End Sub
 Private Sub ProcessWarning(ByVal inMsg As String)
   'Writes warning messages to the defined location(s)
