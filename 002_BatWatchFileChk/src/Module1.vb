@@ -337,7 +337,7 @@ MainExit:
         'Get the value and multiplyer (last char if nonnumeric)
         'If last char is numeric then only digits were entered.
         'Use default multiplyer based on units
-        If InStr("0123456789", Mid(ParmVal, ParmVal.Length, 1)) > 0 Then
+        If InStr("0123456789", Right(ParmVal, 1)) > 0 Then
             TStr = ParmVal
         Else
             TStr2 = Mid(ParmVal, ParmVal.Length, 1)
@@ -402,7 +402,7 @@ MainExit:
         'Get the value and multiplyer (last char if nonnumeric)
         'If last char is numeric then only digits were entered.
         'Use default multiplyer based on units
-        If InStr("0123456789", Mid(ParmVal, ParmVal.Length, 1)) > 0 Then
+        If InStr("0123456789", Right(ParmVal, 1)) > 0 Then
             TStr = ParmVal
         Else
             TStr2 = Mid(ParmVal, ParmVal.Length, 1)
@@ -500,7 +500,9 @@ MainExit:
 
     Private Sub ProcessError(ByVal inMsg As String)
         ' Each logged message starts with a header line giving the machine name.
+        GErrProcName = "ProcessError"
         BatUtil.ProcessMsg(ProcessHdr() & inMsg, EventLogEntryType.Error)
+        GErrProcName = ""
     End Sub
 
     Private Sub ProcessWarning(ByVal inMsg As String)
