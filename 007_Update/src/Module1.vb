@@ -481,6 +481,7 @@ InstallDone:
                 MessageBox.Show("Error retrieving key " & KeyName(ii) & _
                 vbCrLf & "Uninstall will continue.", _
                 "QUAVABEX Programming Warning", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                RKey.Close()
                 Return 0
             End Try
             BldOut(OutDta, ODtaLen, KeyName(ii), KStr)
@@ -513,10 +514,12 @@ InstallDone:
                 MessageBox.Show("Error retrieving cust key " & KeyName(ii) & _
                 vbCrLf & "Uninstall will continue.", _
                 "QUAVABEX Programming Warning", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                RKey.Close()
                 Return 0
             End Try
             BldOut(OutDta, ODtaLen, KeyName(ii), KStr)
         Next ii
+        RKey.Close()
         ' ODtaLen is the 1-based next write position, so one less is the used length. The Mid then
         ' cuts off any trailing padding.
         ODtaLen = ODtaLen - 1
@@ -568,6 +571,7 @@ InstallDone:
             MessageBox.Show("Error writing temp file:" & ex.Message & _
             vbCrLf & "Uninstall will continue.", _
             "QUAVABEX Programming Warning", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            fs.Close()
             Return 0
         End Try
         fsRBA = fsRBA + flLen + FieldLen
