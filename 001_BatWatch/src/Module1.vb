@@ -360,9 +360,7 @@ Private Function WriteEventLog() As String
   'Uses: EmailMsg
   'Sets: EmailMsg: Msg to be written
   Dim eTmp As EventLogEntryType
-  Dim TStr As String
   Dim evLog As EventLog
-  eTmp = Nothing
   eTmp = ActRec.EventType
   ' This body matches the email text, except that a newline is added after the command output.
   EmailMsg = "Date/Time: " & BatUtil.BldDateLine(CurrentDate) & vbNewLine
