@@ -160,7 +160,6 @@ MainExit:
 
         Dim EndOfParms As Boolean = False
         Dim ParmPrefix, Parm As String
-        Dim ptr As Integer
 
         'Set successful RC
         RC = "00"
@@ -204,7 +203,7 @@ MainExit:
             'Get the 2nd character and capitalize it
             ParmPrefix = Mid(Parm, 2, 1)
 
-            'If the value needs validated (gone2..., date, etc.) call the appropriate sub.
+            'If the value needs validated (size, time, etc.) call the appropriate sub.
             'If the value just needs copied to the parm var, do so without calling a function.
             'Verify the parameter is there, and it is a valid parm. If not, print the help screen.
             Select Case ParmPrefix
@@ -324,8 +323,7 @@ MainExit:
         'Return an error if invalid.
 
         Dim TStr, TStr2, TEdit As String
-        Dim ch As Char
-        Dim TNum, ptr, TLimit, ChkMax, TVal As Long
+        Dim TNum, TLimit As Long
 
         'Get the Parm value
         TStr = GetParmArg(CmdArgs)
@@ -389,8 +387,7 @@ MainExit:
         'Return an error if invalid.
 
         Dim TStr, TStr2, TEdit As String
-        Dim ch As Char
-        Dim TNum, ptr, TLimit, ChkMax, TVal As Long
+        Dim TNum, TLimit As Long
 
         'Get the Parm value
         TStr = GetParmArg(CmdArgs)
@@ -454,8 +451,6 @@ MainExit:
     ''' -D takes no value, so it consumes no argument.
     ''' </summary>
     Private Function EditD(ByVal CmdArgs() As String) As String
-
-        Dim TStr As String
 
         Return ""
     End Function
