@@ -457,7 +457,7 @@ Partial Public Class BatWatchFunctions
         Try
             SmtpMail.Send(outMsg)
         Catch ex As Exception
-            Dim inner As New Exception
+            Dim inner As Exception
             Dim outErr As String = "The following exception occurred: " & ex.ToString & vbCrLf
             inner = ex
             Do While Not inner.InnerException Is Nothing
@@ -1354,7 +1354,6 @@ Partial Public Class BatWatchFunctions
                 Return iRC
             End Try
             If i = 0 Then Exit Do
-            If i <> rtnLen Then i = i
             ReadLen = ReadLen + i
             rtnLen = rtnLen - i
         Loop
@@ -1749,15 +1748,13 @@ Partial Public Class BatWatchFunctions
         'and decodes the Deadline information.
 
         'Set the return code to 0.
-        Dim AttrCnt As Integer
         Dim bMsg As String
         Dim bAttr As String
         Dim bVal As String
         Dim bTmp As String
         Dim outActRec As New DeadLineRec
-        Dim rc As String
         Dim i As Integer
-        iRC = CInt("00")
+        iRC = 0
         EMsg = ""
         'read in the action file information.
         Dim sTmp As System.IO.StreamReader
@@ -1785,7 +1782,6 @@ Partial Public Class BatWatchFunctions
         'Read all the information
         Dim lineNum As Integer = 0
         Dim lPos As Integer
-        Dim lVal As String
         Dim lTmp As String
         Dim lLine As String
         Do While sTmp.Peek() > -1
@@ -3672,11 +3668,10 @@ exitSMTP:
         Catch MsgDateerr As Exception
             Return "MsgDate must be in a valid format."
         End Try
-        Dim EditSMTPRec As String
         'Verify from 
-        EditSMTPRec = EditEmailAddr(inRec.FromAddr.Address)
-        If EditSMTPRec <> "" Then
-            Return "Invalid E-mail from address " & inRec.FromAddr.Address & ":" & EditSMTPRec
+        rtnErr = EditEmailAddr(inRec.FromAddr.Address)
+        If rtnErr <> "" Then
+            Return "Invalid E-mail from address " & inRec.FromAddr.Address & ":" & rtnErr
         End If
 
         'Verify if at least 1 send address is specified - to save time.
@@ -3690,27 +3685,27 @@ exitSMTP:
             'Verify To recipients 
             For i = 0 To inRec.ToAddr.Count - 1
                 chkAddr = inRec.ToAddr.Address(i).Address
-                EditSMTPRec = EditEmailAddr(chkAddr)
-                If EditSMTPRec <> "" Then
-                    Return "Invalid E-mail address " & chkAddr & ":" & EditSMTPRec
+                rtnErr = EditEmailAddr(chkAddr)
+                If rtnErr <> "" Then
+                    Return "Invalid E-mail address " & chkAddr & ":" & rtnErr
                 End If
             Next
 
             'Verify Cc recipients 
             For i = 0 To inRec.CcAddr.Count - 1
                 chkAddr = inRec.CcAddr.Address(i).Address
-                EditSMTPRec = EditEmailAddr(chkAddr)
-                If EditSMTPRec <> "" Then
-                    Return "Invalid E-mail address " & chkAddr & ":" & EditSMTPRec
+                rtnErr = EditEmailAddr(chkAddr)
+                If rtnErr <> "" Then
+                    Return "Invalid E-mail address " & chkAddr & ":" & rtnErr
                 End If
             Next
 
             'Verify Bcc recipients 
             For i = 0 To inRec.BccAddr.Count - 1
                 chkAddr = inRec.BccAddr.Address(i).Address
-                EditSMTPRec = EditEmailAddr(chkAddr)
-                If EditSMTPRec <> "" Then
-                    Return "Invalid E-mail address " & chkAddr & ":" & EditSMTPRec
+                rtnErr = EditEmailAddr(chkAddr)
+                If rtnErr <> "" Then
+                    Return "Invalid E-mail address " & chkAddr & ":" & rtnErr
                 End If
             Next
 
@@ -4057,8 +4052,7 @@ exitSMTP:
         MyBase.New()
 
         Try
-            Dim verstring As New Version(Me.QUAVABEXReadRegistry(regProductRel))
-            CurrentVersion = verstring
+            CurrentVersion = New Version(Me.QUAVABEXReadRegistry(regProductRel))
         Catch ex As Exception
         End Try
 

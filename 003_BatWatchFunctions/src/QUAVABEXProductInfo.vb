@@ -10,8 +10,7 @@ Public Class QUAVABEXProductInfo
         ProdName = "ERROR"
         ProdDesc = "ERROR"
         ProdKeyCode = 0
-        Dim w As New Version(0, 0, 0, 0)
-        ProdVersion = w
+        ProdVersion = New Version(0, 0, 0, 0)
         ProdFileSize = 0
         ProdQUAVABEXPrereq = "ERROR"
         ProdOSPrereq = "ERROR"
