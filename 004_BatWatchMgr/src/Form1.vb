@@ -105,7 +105,7 @@ Partial Class Form1
         Help.ShowHelp(Me, BatUtil.HelpFileName, HelpNavigator.TableOfContents)
     End Sub
 
-    Private Sub btnEndBWSvr_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEndBWSvr.Click
+    Private Sub btnEndBWSvr_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEndBWSvr.Click
         frmEndBWSvr.ShowDialog()
     End Sub
 

@@ -32,23 +32,15 @@ Public Class FormEmailInfo
 
     Private Sub btnGo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnGo.Click
         Dim ClntSkt As New TcpClient
-        Dim ClntStream As NetworkStream
         Dim OutBuff() As Byte
         Dim InBuff(10000) As Byte
-        Dim OutBuffLen As Integer
-        Dim PW As String
         Dim TempOutBuff() As Byte
-        Dim EncBuff() As Byte
         Dim EncBuffLen As Integer
         Dim CRC32Byte(3) As Byte
         Dim OutCmd As String
         Dim RtnStr As String
-        Dim TempInBuff() As Byte
         Dim I1 As Integer
         Dim KeyStr As String
-
-        Dim RegQUAVABEXSvrVal As String
-        Dim RegQUAVABEXSvrPortVal As String
 
         OutBuff = New Byte(3) {}
         TempOutBuff = New Byte(3) {}

@@ -62,11 +62,8 @@ Public Class FormTestAction
         Dim edel(), fdel() As Char
         Dim d1, d2 As String
         Dim iTmp(), iTmp2() As String
-        Dim i, j As Integer
-        iTmp2 = Nothing
         d1 = "\"
         edel = d1.ToCharArray()
-        iTmp = Nothing
         d2 = "."
         fdel = d2.ToCharArray()
 

@@ -47,7 +47,7 @@ Public Class FormTestBatSvr
         Dim CRCCalc(3) As Byte
         Dim CRCRead(3) As Byte
         Dim SVR As NetworkStream
-        Dim ProcCode As String
+        Dim OrigUser As String
         Dim writestr As String
         Dim BInput As Byte()
 
@@ -95,10 +95,10 @@ Public Class FormTestBatSvr
         Mid(writestr, 1, 10) = "ECHO"
         Mid(writestr, 11, 4) = BatUtil.CurrentCmdFmt
         Mid(writestr, 15, 30) = System.Environment.MachineName
-        ProcCode = System.Environment.UserDomainName
-        If ProcCode <> "" Then ProcCode = ProcCode & "\"
-        ProcCode = ProcCode & System.Environment.UserName
-        Mid(writestr, 45, 60) = ProcCode
+        OrigUser = System.Environment.UserDomainName
+        If OrigUser <> "" Then OrigUser = OrigUser & "\"
+        OrigUser = OrigUser & System.Environment.UserName
+        Mid(writestr, 45, 60) = OrigUser
         Mid(writestr, 105, 1) = "Y"
 
         'Create the packet
@@ -116,7 +116,7 @@ Public Class FormTestBatSvr
         Catch ex As Exception
             lblMsg.Text = lblMsg.Text & vbCrLf & "Write Error" & ex.Message
             ' Failures after the connect jump here so the client still gets closed.
-            GoTo endInsertRecord
+            GoTo CloseConnection
         End Try
         lblMsg.Text = lblMsg.Text & " OK"
 
@@ -129,7 +129,7 @@ Public Class FormTestBatSvr
 
         If TDec <> 0 Then
             lblMsg.Text = lblMsg.Text & vbCrLf & BatUtil.EMsg
-            GoTo endInsertRecord
+            GoTo CloseConnection
         End If
 
         If ErrStr = "Y" Then
@@ -138,12 +138,12 @@ Public Class FormTestBatSvr
             lblMsg.Text = "CRC Error. Recieved " & _
                 BatUtil.ToHex(CRCRead) & ". Calculated " & _
                 BatUtil.ToHex(CRCCalc) & ". Input String:" & RetStr
-            GoTo endInsertRecord
+            GoTo CloseConnection
         End If
 
         lblMsg.Text = lblMsg.Text & " " & Mid(RetStr, 1, OutPacketSize)
 
-endInsertRecord:
+CloseConnection:
         lblMsg.Text = lblMsg.Text & vbCrLf & "Close:"
         Try
             TCPClt.Close()

@@ -82,7 +82,6 @@ Public Class FormTestSignal
         ' Send test message
         OutStr = "ECHO" & Space(6) & BatUtil.CurrentCmdFmt
         OutBytes = System.Text.Encoding.ASCII.GetBytes(OutStr)
-        OutBytes = System.Text.Encoding.ASCII.GetBytes(OutStr)
         ' OutLen starts at the full capacity of OutBuf, which is 101 bytes because ReDim (100)
         ' gives indices 0 thru 100.
         OutLen = OutBuf.Length
@@ -96,7 +95,7 @@ Public Class FormTestSignal
         Catch e2 As Exception
             lblMsg.Text &= vbCrLf & "Write Error" & e2.Message
             ' On a write failure, skip the read but still close the connection.
-            GoTo ReadError
+            GoTo CloseConnection
         End Try
         lblMsg.Text &= " OK"
 
@@ -121,7 +120,7 @@ Public Class FormTestSignal
                 lblMsg.Text &= " " & Mid(RpyData, 1, OutLen)
             End If
         End If
-ReadError:
+CloseConnection:
 
         ' Close
         lblMsg.Text &= vbCrLf & "Close:"
