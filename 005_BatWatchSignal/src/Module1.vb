@@ -41,10 +41,6 @@ Module Module1
     Public RC As String
     Public strStdIn As String
     Public SvrLogFile As String
-    Public Declare Function CRC32 Lib "CRC32.dll" (ByVal inBuff() As Byte, ByVal inOffset As Integer, ByVal inBuffLen As Integer, ByVal rtnCRC() As Byte) As Integer
-    Public Declare Function InitArea Lib "ProcessBytes.dll" (ByVal ToArea() As Byte, ByVal ToLen As Integer, ByVal InitChar As String) As Integer
-    Public Declare Function MoveArea Lib "ProcessBytes.dll" (ByVal ToArea() As Byte, ByVal ToOffset As Integer, ByVal FromArea() As Byte, ByVal FromOffset As Integer, ByVal ToLen As Integer) As Integer
-    Public Declare Function CompArea Lib "ProcessBytes.dll" (ByVal Area1() As Byte, ByVal Offset1 As Integer, ByVal Area2() As Byte, ByVal Offset2 As Integer, ByVal ToLen As Integer) As Integer
 
     ''' <summary>
     ''' Registry settings must load before the arguments are parsed, because the -S and -P defaults
@@ -56,13 +52,13 @@ Module Module1
         'Get settings from the registry
         RC = GetRegSettings()
         If RC <> "00" Then
-            GoTo Mn
+            GoTo MainExit
         End If
         ' A non-empty result here ends the run before any argument is parsed or any signal is
         ' sent. RC is still "00" at this point.
         TStr = BatUtil.ChkRegP(BatUtil.regTempPW, True)
         If TStr <> "" Then
-            GoTo Mn
+            GoTo MainExit
         End If
         'Process any parms passed in to override config file settings
         NumArgs = UBound(CmdArgs)
@@ -77,19 +73,19 @@ Module Module1
         HelpReq = False
         RC = ProcessParms(CmdArgs)
         If RC <> "00" Then
-            GoTo Mn
+            GoTo MainExit
         End If
         If HelpReq = True Then
             PrintHelp()
-            GoTo Mn
+            GoTo MainExit
         End If
         'Send the signal to the system
         TStr = SendSignal()
         If TStr <> "" Then
             RC = "10"
-            GoTo Mn
+            GoTo MainExit
         End If
-Mn:
+MainExit:
         ' The pause happens only on failure with -E, so the console output can be read before the
         ' window closes.
         If Not (RC = "00") And DebugMode = True Then
@@ -124,7 +120,7 @@ Mn:
             ' Running past the last argument is the normal way out of the loop. Every other exit
             ' is a Return.
             If ArgNum > NumArgs Then
-                GoTo PP2
+                GoTo CheckParms
             End If
             ParmText = UCase(Trim(CmdArgs(ArgNum)))
             ArgNum = ArgNum + 1
@@ -217,7 +213,7 @@ Mn:
                     Return "10"
             End Select
         Loop
-PP2:
+CheckParms:
         '
         '   Check set of parms for completeness
         '

@@ -139,13 +139,13 @@ Partial Module Module1
             EMsg = "Connect error: " + ex.Message + " " & BatUtil.AddConnectErrNotes
             ' No stream exists yet, so Close is skipped and the code goes straight to the relay
             ' decision.
-            GoTo SndSub2
+            GoTo CheckSent
         End Try
         Try                                                                 'Make sure the socket doesn't close 
             TStream = tSock.GetStream                                       'immediately on sending the last
         Catch ex As Exception
             EMsg = "Getstream error: " + ex.Message + " " & BatUtil.AddConnectErrNotes
-            GoTo SndSubX
+            GoTo CloseSocket
         End Try
         ' ASCII encoding turns each non-ASCII character into "?". This keeps 256 characters as 256
         ' bytes.
@@ -157,40 +157,40 @@ Partial Module Module1
             TStream.Write(Msg_Bytes, 0, OutputLen)                           'Send the message to the server and wait for a reply
         Catch ex As Exception
             EMsg = " Signal Write Error:" + ex.Message
-            GoTo SndSubX
+            GoTo CloseSocket
         End Try
         ' A nonzero result means the receive failed, and the reason is in BatUtil.EMsg. CRCChk "Y"
         ' marks a checksum mismatch.
         TDec = BatUtil.GetPacket(tSock, TStream, TaskName, BatUtil.CurrentCmdFmt, "Y", Msg_Bytes, IOString, OutputLen, CRCChk, CRCVal, TempCRC)
         If TDec <> 0 Then
             EMsg = BatUtil.EMsg
-            GoTo SndSubX
+            GoTo CloseSocket
         End If
         If CRCChk = "Y" Then
             EMsg = "CRC Error. Recieved " + BatUtil.ToHex(TempCRC) + ". Calculated " + BatUtil.ToHex(CRCVal) + ". Input String:" & IOString
-            GoTo SndSubX
+            GoTo CloseSocket
         End If
         ' The reply starts with a two-character status, where "00" means accepted. Any other
         ' status must be followed by error text starting at position 3.
         If OutputLen < 6 Then
             EMsg = "SendSignal Reply: Len < 6" + IOString
-            GoTo SndSubX
+            GoTo CloseSocket
         End If
         TStr = RTrim(Mid(IOString, 1, 2))
         If TStr <> "00" Then
             If OutputLen < 7 Then
                 EMsg = "SendSignal Reply Error: Len < 7" + IOString
-                GoTo SndSubX
+                GoTo CloseSocket
             End If
             EMsg = "SendSignal Reply Error: " + Trim(Mid(IOString, 3))
-            GoTo SndSubX
+            GoTo CloseSocket
         End If
-SndSubX:
+CloseSocket:
         Try
             tSock.Close()
         Catch ex As Exception
         End Try
-SndSub2:
+CheckSent:
         ' EMsg is never assigned on the success path. In VB, Nothing compares equal to "".
         If EMsg = "" Then
             Return ""
@@ -245,7 +245,7 @@ SndSub2:
             tSock.Connect(SysName, SvrPortNum)
         Catch ex As Exception
             RMsg = "Connect error: " + ex.Message + " " & BatUtil.AddConnectErrNotes
-            GoTo Rel1
+            GoTo CheckRelayed
         End Try
         Output_Bytes = System.Text.ASCIIEncoding.ASCII.GetBytes(IOString)  'Message is a 512 byte message
         OutputLen = Len(IOString)                                          'Convert message to an output string
@@ -286,19 +286,19 @@ EndRelay:
             tSock.Close()
         Catch ex As Exception
         End Try
-Rel1:
+CheckRelayed:
         If RMsg <> "" Then
             ' Both the relay error and the original direct-send error are logged so the whole
             ' failure can be seen.
             ProcessError("Unable to relay signal due to error:" + RMsg + vbCrLf + "Original error:" + inErrStr)
             EMsg = RMsg
-            GoTo Rel2
+            GoTo RelayExit
         End If
         ' A successful relay is logged only as a warning and returns an empty string, so Main
         ' exits with 0.
         ProcessWarning("Problem contacting BatWatch server. Signal relayed to local server for retries:" + vbCrLf + inErrStr)
         EMsg = ""
-Rel2:
+RelayExit:
         Return EMsg
     End Function
 
