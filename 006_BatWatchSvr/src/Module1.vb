@@ -64,12 +64,7 @@ Module Module1
 
         argidx = UBound(CmdArgs)
         If argidx < 0 Then
-            TStr = "N"
-            If TStr = "Y" Then
-                DebugMode = True
-            Else
-                DebugMode = False
-            End If
+            DebugMode = False
         Else
             If UCase(CmdArgs(0)) = "Y" Then
                 DebugMode = True
@@ -655,7 +650,6 @@ RetryConnect:
         Dim DLFiles() As IO.FileInfo = DirInfo.GetFiles()
         Dim DLFile As IO.FileInfo
         Dim idx As Integer
-        Dim SkipDL As Boolean
         Dim ProcDL As Boolean
         Dim EmRC As String
         Dim EventLog1 As EventLog
@@ -804,7 +798,6 @@ NextDL:
         Dim wUtilLogFilestream As FileStream
         Dim idx As Integer
         Dim wRC As Object
-        Dim wEMsg As String
         Dim wUtilLogFileLen As Integer
         Dim wByte(BatUtil.SignalRecl - 1) As Byte
         Dim wRecency As Date
@@ -1012,7 +1005,6 @@ NextRec:
         Dim wUtilLogInFileName As String
         Dim wByte(BatUtil.SignalRecl - 1) As Byte
         Dim wRC As Object
-        Dim wEMsg As String
         Dim wRecencyRec As String
         Dim wDLName As Object
         Dim wITName As Object
@@ -1034,7 +1026,7 @@ NextRec:
                 ProcessError("Error Deleting existing work file " & wUtilLogOutFileName & ":" & ex.Message)
                 RC = "21"
                 Shutdown = True
-                GoTo RetrunFail
+                GoTo ReturnFail
             End Try
         End If
 
@@ -1045,7 +1037,7 @@ NextRec:
             ProcessError("Error opening Signal file:" & ex.Message)
             RC = "21"
             Shutdown = True
-            GoTo RetrunFail
+            GoTo ReturnFail
         End Try
 
         Try
@@ -1055,7 +1047,7 @@ NextRec:
             ProcessError("Error opening Work Signal file:" & ex.Message)
             RC = "21"
             Shutdown = True
-            GoTo RetrunFail
+            GoTo ReturnFail
         End Try
 
         'Copy the active signals that are still recent to the work file
@@ -1071,7 +1063,7 @@ NextRec:
                 ProcessError("Error reading Signal file:" & ex.Message)
                 RC = "21"
                 Shutdown = True
-                GoTo RetrunFail
+                GoTo ReturnFail
             End Try
 
             If TDec = 0 Then Exit Do
@@ -1111,7 +1103,7 @@ NextRec:
                     ProcessError("Error writing New Signal Rec " & wRecencyRec & ":" & ex.Message)
                     RC = "21"
                     Shutdown = True
-                    GoTo RetrunFail
+                    GoTo ReturnFail
                 End Try
                 wUtilLogOutFileLen = wUtilLogOutFileLen + BatUtil.SignalRecl
             End If
@@ -1129,7 +1121,7 @@ NextPurgeRec:
             ProcessError("Error Deleting existing file " & wUtilLogInFileName & ":" & ex.Message)
             RC = "21"
             Shutdown = True
-            GoTo RetrunFail
+            GoTo ReturnFail
         End Try
 
         'Rename File
@@ -1139,7 +1131,7 @@ NextPurgeRec:
             ProcessError("Error copying file " & wUtilLogOutFileName & " to " & wUtilLogInFileName & ":" & ex.Message)
             RC = "21"
             Shutdown = True
-            GoTo RetrunFail
+            GoTo ReturnFail
         End Try
 
 
@@ -1150,10 +1142,10 @@ NextPurgeRec:
             ProcessError("Error Deleting work file " & wUtilLogOutFileName & ":" & ex.Message)
             RC = "21"
             Shutdown = True
-            GoTo RetrunFail
+            GoTo ReturnFail
         End Try
 
-RetrunFail:
+ReturnFail:
 
     End Sub
 
@@ -1197,7 +1189,7 @@ RetrunFail:
             ProcessError(RWRC)
             RC = "21"
             Shutdown = True
-            GoTo RetrunFail
+            GoTo ReturnFail
         End Try
 
         'Locate Ready relays.
@@ -1323,7 +1315,7 @@ RewriteRelay:
 NextRelay:
             InLen = InLen + BatUtil.RelayRecl
         Loop
-RetrunFail:
+ReturnFail:
         Try
             wUtilLogInFilestream.Close()
         Catch ex As Exception
@@ -1342,7 +1334,6 @@ RetrunFail:
         Dim iStream As NetworkStream
         Dim RetMsg As String
         Dim ReadLen As Integer
-        Dim ReadTotLen As Integer
         Dim GetRC As String
 
         Dim iDSSock As New TcpClient()
@@ -1443,13 +1434,6 @@ CloseSock:
 
         Dim wRC As Object
         Dim wRecencyRec As String
-        Dim wDLName As Object
-        Dim wITName As Object
-        Dim wSysName As Object
-        Dim wUserName As Object
-        Dim wFunctionName As Object
-        Dim wStepName As Object
-        Dim wTimeStamp As Object
         Dim InLen As Long
 
         wUtilLogInFileName = DataPath & "\Relays" & BatUtil.WorkSuffix
@@ -1463,7 +1447,7 @@ CloseSock:
                 ProcessError("Error Deleting existing work file " & wUtilLogOutFileName & ":" & ex.Message)
                 RC = "21"
                 Shutdown = True
-                GoTo RetrunFail
+                GoTo ReturnFail
             End Try
         End If
 
@@ -1475,7 +1459,7 @@ CloseSock:
             ProcessError("Error opening Relay file:" & ex.Message)
             RC = "21"
             Shutdown = True
-            GoTo RetrunFail
+            GoTo ReturnFail
         End Try
 
 
@@ -1486,7 +1470,7 @@ CloseSock:
             ProcessError("Error opening Work Relay file:" & ex.Message)
             RC = "21"
             Shutdown = True
-            GoTo RetrunFail
+            GoTo ReturnFail
         End Try
 
         'Copy the active relays to the work file
@@ -1503,7 +1487,7 @@ CloseSock:
                 ProcessError("Error reading Relay file:" & ex.Message)
                 RC = "21"
                 Shutdown = True
-                GoTo RetrunFail
+                GoTo ReturnFail
             End Try
 
             If TDec = 0 Then Exit Do
@@ -1528,7 +1512,7 @@ CloseSock:
                 ProcessError("Error writing New Relay Rec " & wRecencyRec & ":" & ex.Message)
                 RC = "21"
                 Shutdown = True
-                GoTo RetrunFail
+                GoTo ReturnFail
             End Try
 
             wUtilLogOutFileLen = wUtilLogOutFileLen + BatUtil.RelayRecl
@@ -1548,7 +1532,7 @@ NextRelayRec:
             ProcessError("Error Deleting Relay existing file " & wUtilLogInFileName & ":" & ex.Message)
             RC = "21"
             Shutdown = True
-            GoTo RetrunFail
+            GoTo ReturnFail
         End Try
 
         'Rename File
@@ -1558,7 +1542,7 @@ NextRelayRec:
             ProcessError("Error copying file " & wUtilLogOutFileName & " to " & wUtilLogInFileName & ":" & ex.Message)
             RC = "21"
             Shutdown = True
-            GoTo RetrunFail
+            GoTo ReturnFail
         End Try
 
 
@@ -1569,10 +1553,10 @@ NextRelayRec:
             ProcessError("Error Deleting work file " & wUtilLogOutFileName & ":" & ex.Message)
             RC = "21"
             Shutdown = True
-            GoTo RetrunFail
+            GoTo ReturnFail
         End Try
 
-RetrunFail:
+ReturnFail:
 
     End Sub
 
