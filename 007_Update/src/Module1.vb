@@ -200,9 +200,6 @@ Module Module1
         tmpDir = WindowsVolume & "Temp"
         tmpFName = tmpDir & "\" & Manufacturer & " " & ProductName & ".txt"
 
-        Dim ProdKey As Microsoft.Win32.RegistryKey
-        ProdKey = Microsoft.Win32.Registry.LocalMachine
-
         ' Without a saved file the defaults stay in place.
         If Not System.IO.Directory.Exists(tmpDir) Then GoTo InstallDone
         If Not System.IO.File.Exists(tmpFName) Then GoTo InstallDone
@@ -244,7 +241,7 @@ Module Module1
             End Try
             fsRBA = fsRBA + intErr
             ' A short read means the data after the clear-text header is not made of whole
-            ' 128-byte blocks. Rejecting it keeps EDtaLen a multiple of 128, which Decrpt needs.
+            ' 128-byte blocks. Rejecting it keeps EDtaLen a multiple of 128, which Decrypt needs.
             If intErr < 128 Then
                 MessageBox.Show("Error processing temp file: Data length error. " & vbCrLf & _
                    "Install will continue, data settings will be lost.", _
@@ -261,7 +258,7 @@ Module Module1
         Catch ex As Exception
         End Try
 
-        OutDta = Decrpt(EData, 0, EDtaLen)
+        OutDta = Decrypt(EData, 0, EDtaLen)
 
         ' Initialize file position and write Registry settings
 
@@ -470,7 +467,6 @@ InstallDone:
         ' ODtaLen is a 1-based write position from here on: the first value starts right after the
         ' five-character count.
         ODtaLen = 1
-        OutDta = ""
         OutDta = BatUtil.ZeroFill(KeyCount, FieldLen)
         ODtaLen = ODtaLen + FieldLen
         For ii = 0 To (KeyCount - 1)
@@ -649,13 +645,11 @@ InstallDone:
 
         ' Dimension variables
 
-        Dim ut As Integer     ' Temporary length used for padding
         Dim utLen As Integer  ' LItteral length of string
         Dim lenStr As String
 
         ' Get data length and zero fill in front of length
 
-        utLen = 1
         If TrimIn Then
             utLen = Len(RTrim(inVal))
         Else
@@ -748,8 +742,6 @@ InstallDone:
         ' Get stored data length from config file
 
         ' Dimension variables
-
-        Dim InBuff(FieldLen - 1) As Byte
 
         ' The five characters at ODtaPos must be digits, or CInt throws.
         If Len(OutDta) < ODtaPos + FieldLen - 1 Then
@@ -844,7 +836,7 @@ InstallDone:
         EncryptStr = ""
     End Function
 
-    Private Function Decrpt(ByVal inBuff() As Byte, ByVal inPos As Integer, ByVal inLen As Integer) As String
+    Private Function Decrypt(ByVal inBuff() As Byte, ByVal inPos As Integer, ByVal inLen As Integer) As String
 
         Dim tOut As String
         Dim iPos As Integer     ' Input position
@@ -878,15 +870,14 @@ InstallDone:
                 EMsg = "Decrypt error at position " & CStr(iPos) & ": " & ex.Message
                 ' On failure the reason goes to EMsg and the result is empty. GetInLen then
                 ' reports "EOF", so the install warning shows "EOF" rather than the decrypt error.
-                Decrpt = ""
-                Return Decrpt
+                Return ""
             End Try
 
             eOut = eOut & tOut
 
             iPos = iPos + 128
         End While
-        Decrpt = eOut
+        Decrypt = eOut
     End Function
 
 End Module
