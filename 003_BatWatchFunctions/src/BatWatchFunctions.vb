@@ -228,6 +228,7 @@ Partial Public Class BatWatchFunctions
             End If
 
             rkProducts.SetValue(ValueName, Value)
+            rkProducts.Close()
 
         Catch error_variable As Exception
 
@@ -357,6 +358,7 @@ Partial Public Class BatWatchFunctions
             End If
 
             rkProducts.SetValue(ValueName, Value)
+            rkProducts.Close()
 
         Catch error_variable As Exception
 
